@@ -2,7 +2,7 @@ Imports MyExtensionsTools.ExtenDate
 Imports System.Data.SqlClient
 Imports System.Web
 Imports System.Web.UI
-Imports MyWebTools.BaseFun
+Imports MyAutoDataCollection.BaseFun
 
 Public Class CollectByWhereText
     Private strWhereText As String = ""
