@@ -29,7 +29,7 @@ Namespace MyWebTools
             ElseIf TypeOf parCtrl Is Label Then
                 CType(parCtrl, Label).Text = parVal & ""
             ElseIf TypeOf parCtrl Is CheckBox Then
-                CType(parCtrl, CheckBox).Checked = (parVal & "").ToMyBoolean()
+                CType(parCtrl, CheckBox).Checked = CStr(parVal & "").ToMyBoolean()
             ElseIf TypeOf parCtrl Is ListControl Then
                 CType(parCtrl, ListControl).SelectedValue = parVal & ""
             ElseIf TypeOf parCtrl Is HiddenField Then
