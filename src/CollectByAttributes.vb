@@ -101,9 +101,9 @@ Public Class CollectByAttributes
                 End Try
             Next
 
-            ' This overwrites the flag with this level's result. Only values found by this call
-            ' decide whether the caller adds the row.
-            parAddRowFlag = lvIsAddrow
+            ' Values found here or in the HtmlTableCell children searched above decide whether the
+            ' caller adds the row.
+            parAddRowFlag = parAddRowFlag OrElse lvIsAddrow
         End Sub
         ''' <summary>
         ''' This fills parDataRow without reporting whether any value was written.

@@ -127,7 +127,7 @@ Public Class CollectByDataTable
             For Each lcDataRow As GridViewRow In parGridView.Rows
                 '判斷是否有勾選刪除
                 lvMainFlag = False
-                lvMainFlag = ObjCtrlTool.GetCtrlVal(lcDataRow, parDelCBName).ToString.ToMyBoolean
+                lvMainFlag = CStr(ObjCtrlTool.GetCtrlVal(lcDataRow, parDelCBName) & "").ToMyBoolean
                 If lvMainFlag = False Then
                     CollectByDataTable.SingleData.CollectData(lcDataRow, parDT, parCtlInitalName)
                 End If
@@ -142,7 +142,7 @@ Public Class CollectByDataTable
             For Each lcDataRow As DataGridItem In parDataGrid.Items
                 '判斷是否有勾選刪除
                 lvMainFlag = False
-                lvMainFlag = ObjCtrlTool.GetCtrlVal(lcDataRow, parDelCBName).ToString.ToMyBoolean
+                lvMainFlag = CStr(ObjCtrlTool.GetCtrlVal(lcDataRow, parDelCBName) & "").ToMyBoolean
                 If lvMainFlag = False Then
                     CollectByDataTable.SingleData.CollectData(lcDataRow, parDT, parCtlInitalName)
                 End If
@@ -158,7 +158,7 @@ Public Class CollectByDataTable
                 '判斷是否有勾選刪除
                 lvMainFlag = ""
                 lvMainFlag = CStr(ObjCtrlTool.GetCtrlVal(lcDataRow, parDelCBName) & "")
-                If lvMainFlag <> "1" Then
+                If Not lvMainFlag.ToMyBoolean Then
                     CollectByDataTable.SingleData.CollectData(lcDataRow, parDT, parCtlInitalName)
                 End If
             Next

@@ -165,6 +165,7 @@ Public Class CollectByEntity
             Dim lvRowFlag As Boolean
             For Each lvTmpItem In parDataGrid.Items
                 lvRowChange = False
+                CollectByEntity.ClearEntityVal(parEntityObj)
                 lvDelFlag = False
                 If parDelCBName <> Nothing Then
                     lvDelFlag = MyExtensionsTools.ExtenBoolean.ToMyBoolean(MyWebTools.ObjCtrlTool.GetCtrlVal(lvTmpItem, parDelCBName).ToString)
@@ -175,7 +176,7 @@ Public Class CollectByEntity
                         CollectByEntity.SingleData.CollectData(lvTmpCtrlCell, parEntityObj, lvRowFlag)
                         If lvRowFlag AndAlso Not lvRowChange Then lvRowChange = True
                     Next
-                    If lvRowChange Then lvResultList.Add(parEntityObj)
+                    If lvRowChange Then lvResultList.Add(MultipleData.DeepClone(parEntityObj))
                 End If
             Next
             Return lvResultList
@@ -191,6 +192,7 @@ Public Class CollectByEntity
             Dim lvRowFlag As Boolean
             For Each lvTmpItem In parRepeater.Items
                 lvRowChange = False
+                CollectByEntity.ClearEntityVal(parEntityObj)
                 lvDelFlag = False
                 If parDelCBName <> Nothing Then
                     lvDelFlag = MyExtensionsTools.ExtenBoolean.ToMyBoolean(MyWebTools.ObjCtrlTool.GetCtrlVal(lvTmpItem, parDelCBName).ToString)
@@ -201,7 +203,7 @@ Public Class CollectByEntity
                         CollectByEntity.SingleData.CollectData(lvTmpCtrlCell, parEntityObj, lvRowFlag)
                         If lvRowFlag AndAlso Not lvRowChange Then lvRowChange = True
                     Next
-                    If lvRowChange Then lvResultList.Add(parEntityObj)
+                    If lvRowChange Then lvResultList.Add(MultipleData.DeepClone(parEntityObj))
                 End If
             Next
             Return lvResultList
@@ -252,13 +254,13 @@ Public Class CollectByEntity
         Dim lvPropVal As Object
         Dim lvSetFlag As Boolean
         ' The first writable property with the name gets the value after
-        ' BaseFun.GetObjValByEntityDataType maps it using that property.
+        ' BaseFun.GetObjValByEntityDataType maps it using that property, converted to its type.
         For Each lvTmpProp In parEntityObj.GetType.GetProperties()
             If lvTmpProp.CanWrite Then
                 lvSetFlag = lvTmpProp.Name = parEntityName
                 If lvSetFlag Then
                     lvPropVal = BaseFun.GetObjValByEntityDataType(lvTmpProp, parValue)
-                    lvTmpProp.SetValue(parEntityObj, lvPropVal, Nothing)
+                    lvTmpProp.SetValue(parEntityObj, Convert.ChangeType(lvPropVal, lvTmpProp.PropertyType), Nothing)
                     Exit Sub
                 End If
             End If

@@ -29,6 +29,7 @@ Namespace MyTools
             Else
                 Return ""
             End If
+            If lvDate.Year <= 1911 Then Return ""
             Return (lvDate.Year - 1911) & lvDate.ToString("/MM/dd", CultureInfo.InvariantCulture)
         End Function
 
