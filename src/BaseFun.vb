@@ -113,16 +113,18 @@ Public Class BaseFun
     Public Shared Function GetObjValByDataType(parDataType As SqlDbType, ByRef parObjVal As Object)
         Dim _objVal
 
-        ' Empty input returns an empty string here and not DBNull, because the result is display
-        ' text.
+        ' Empty input returns an empty string here and not DBNull; the caller adds no search term
+        ' for it.
         If IsDBNull(parObjVal) Or parObjVal Is Nothing OrElse parObjVal & "" = "" Then
             _objVal = ""
         Else
             Select Case parDataType
-                Case SqlDbType.Binary, SqlDbType.Int, SqlDbType.Money, SqlDbType.Real, SqlDbType.SmallInt, SqlDbType.SmallMoney _
+                Case SqlDbType.BigInt, SqlDbType.Decimal, SqlDbType.Float, SqlDbType.Int, SqlDbType.Money, SqlDbType.Real, SqlDbType.SmallInt, SqlDbType.SmallMoney _
                     , SqlDbType.TinyInt
-                    _objVal = MyTools.NumTool.FormatNumberVal(Val(parObjVal & ""))
-                Case SqlDbType.DateTime, SqlDbType.SmallDateTime, SqlDbType.Timestamp, SqlDbType.Date, SqlDbType.DateTime2
+                    ' The value becomes a SQL parameter, so thousands separators are removed and
+                    ' none are added: "1,000" gives 1000.
+                    _objVal = Val(Replace(parObjVal & "", ",", ""))
+                Case SqlDbType.DateTime, SqlDbType.SmallDateTime, SqlDbType.Date, SqlDbType.DateTime2
                     Dim _parDateType As Integer = Val(MyTools.ConfigTool.GetAppSettingVal("DateFormatType") & "")
                     Select Case _parDateType
                         Case 1

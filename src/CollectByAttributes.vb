@@ -147,16 +147,9 @@ Public Class CollectByAttributes
         ''' <param name="parParentCtrl">指定页面中的控件作为父控件，函数会将分析该控件中的所有控件</param>
         ''' <remarks></remarks>
         Public Shared Sub ClearCtrlData(ByRef parParentCtrl As Object, ByRef parDT As DataTable)
-            ' This mutates parDT. An empty table gets one blank row so that every bound control is
-            ' filled with empty text. With several rows, each row overwrites the controls in turn
-            ' and the last one wins.
-            If parDT.Rows.Count = 0 Then
-                parDT.Rows.Add(parDT.NewRow)
-            End If
-
-            For Each itemRow As DataRow In parDT.Rows
-                Call SetDataToCtrl(parParentCtrl, itemRow)
-            Next
+            ' A blank row of parDT, never added to it, fills every bound control with empty text,
+            ' whatever rows parDT holds.
+            Call SetDataToCtrl(parParentCtrl, parDT.NewRow)
         End Sub
 
         ''' <summary>根据parDataRow中指定的列名，将值填入ASPX页面中有指定属性（属性名：DBFieldName，值为列名）的HTML控件中
@@ -175,6 +168,10 @@ Public Class CollectByAttributes
             Dim lvDBFieldName As String = ""
             For Each itemCtrl In parParentCtrl.Controls
                 Try
+                    If TypeOf itemCtrl Is HtmlControls.HtmlTableCell AndAlso CType(itemCtrl, Control).HasControls Then
+                        Call SetDataToCtrl(itemCtrl, parDataRow)
+                    End If
+
                     lvDBFieldName = CType(itemCtrl, Object).Attributes("DBFieldName")
 
                     If (lvDBFieldName & "") = "" Then
@@ -216,6 +213,10 @@ Public Class CollectByAttributes
             For Each itemCtrl In parParentCtrl.Controls
 
                 Try
+                    If TypeOf itemCtrl Is HtmlControls.HtmlTableCell AndAlso CType(itemCtrl, Control).HasControls Then
+                        Call SetDataToCtrl(itemCtrl, parDataRow, parAddItem)
+                    End If
+
                     lvDBFieldName = CType(itemCtrl, Object).Attributes("DBFieldName")
 
                     If (lvDBFieldName & "") = "" Then

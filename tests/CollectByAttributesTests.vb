@@ -41,7 +41,7 @@ Public Class CollectByAttributesTests
     Public Sub AnEmptyTableClearsTheBoundControls()
         Dim lvPage = NewPage("Ann", "5", "104/04/27"), lvDT = NewTable()
         CollectByAttributes.SingleData.ClearCtrlData((lvPage), lvDT)
-        Assert.Equal(1, lvDT.Rows.Count)
+        Assert.Equal(0, lvDT.Rows.Count)
         Assert.Equal({"", "", ""}, {Text(lvPage, "Name"), Text(lvPage, "Age"), Text(lvPage, "Born")})
 
         Fill(lvPage, "Ann", "5")

@@ -19,11 +19,11 @@ Public Class CollectByEntityTests
     Public Sub MultipleCollectDataGivesOneCopyPerRow()
         Dim lvGrid = NewGrid(Of DataGrid)(2), lvRepeater = NewGrid(Of Repeater)(2)
         Fill(lvGrid.Items(0), "Dan", "1")
-        Fill(lvGrid.Items(1), "Eve", "2")
+        Fill(lvGrid.Items(1), "Eve", "")
         Fill(lvRepeater.Items(0), "Dan", "1")
-        Fill(lvRepeater.Items(1), "Eve", "2")
-        Assert.Equal({"Dan", "Eve"}, CollectByEntity.MultipleData.CollectData(lvGrid, New Person).Select(Function(p) p.Name))
-        Assert.Equal({"Dan", "Eve"}, CollectByEntity.MultipleData.CollectData(lvRepeater, New Person).Select(Function(p) p.Name))
+        Fill(lvRepeater.Items(1), "Eve", "")
+        Assert.Equal({"Dan 1", "Eve 0"}, CollectByEntity.MultipleData.CollectData(lvGrid, New Person).Select(Function(p) p.Name & " " & p.Age))
+        Assert.Equal({"Dan 1", "Eve 0"}, CollectByEntity.MultipleData.CollectData(lvRepeater, New Person).Select(Function(p) p.Name & " " & p.Age))
     End Sub
 
     <Fact>

@@ -3,7 +3,7 @@ Public Class WhereTextAndBaseFunTests
         Dim lvPage = NewPage("", "", "")
         lvPage.Controls(0).Controls.Add(New SearchBox With {.ID = "q1", .WhereText = "Name", .Text = "ab", .WhereOperator = MyEnumTools.EnumSQL.WhereOperatorType.Like_AllIn})
         lvPage.Controls(0).Controls.Add(New SearchBox With {.ID = "q2", .WhereText = "Note", .Text = ""})
-        lvPage.Controls(0).Controls.Add(New SearchBox With {.ID = "q3", .WhereText = "Age", .Text = "5", .DBFieldDataType = "Int",
+        lvPage.Controls(0).Controls.Add(New SearchBox With {.ID = "q3", .WhereText = "Age", .Text = "1,000", .DBFieldDataType = "Int",
                                                            .WhereOperator = MyEnumTools.EnumSQL.WhereOperatorType.Large_And_Equal})
         lvPage.Controls(0).Controls.Add(New SearchBox With {.ID = "q4", .WhereText = "Town", .Text = "Tai"})
         Return lvPage
@@ -14,7 +14,7 @@ Public Class WhereTextAndBaseFunTests
         Dim lvWhere As String = "", lvParams As New MyDBTools.DBBaseTool.ParameterCollection
         AutoGenWhereText.GetWhereText((SearchPage()), lvWhere, lvParams)
         Assert.Equal(" And Name Like @parAtuoParam1 And Age >= @parAtuoParam2 And Town = @parAtuoParam3", lvWhere)
-        Assert.Equal({"@parAtuoParam1=%ab%", "@parAtuoParam2=5", "@parAtuoParam3=Tai"}, lvParams.Select(Function(p) p.ParameterName & "=" & p.Value))
+        Assert.Equal({"@parAtuoParam1=%ab%", "@parAtuoParam2=1000", "@parAtuoParam3=Tai"}, lvParams.Select(Function(p) p.ParameterName & "=" & p.Value))
         Assert.Equal(SqlDbType.Int, lvParams(1).SqlDbType)
     End Sub
 
@@ -46,7 +46,6 @@ Public Class WhereTextAndBaseFunTests
     Public Sub DisplayFollowsTheDateFormatTypeSetting()
         Dim lvBorn = NewTable().Columns("Born")
         Assert.Equal("104/04/27", BaseFun.SetObjValByColDataType(lvBorn, #4/27/2015#))
-        Assert.Equal("1,234", BaseFun.GetObjValByDataType(SqlDbType.Int, "1234"))
         WithDateFormatType("2", Sub()
                                     Assert.Equal("2015/04/27", BaseFun.SetObjValByColDataType(lvBorn, #4/27/2015#))
                                     Assert.Equal("2015/04/27", BaseFun.GetObjValByDataType(SqlDbType.Date, "104/04/27"))
