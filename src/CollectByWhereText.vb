@@ -7,7 +7,7 @@ Imports MyAutoDataCollection.BaseFun
 Public Class CollectByWhereText
     Private strWhereText As String = ""
     Private objParams As MyDBTools.DBBaseTool.ParameterCollection
-    Private intAtuoParamNo As Integer = 0
+    Private intAutoParamNo As Integer = 0
     Public Sub New()
         objParams = New MyDBTools.DBBaseTool.ParameterCollection
     End Sub
@@ -41,13 +41,13 @@ Public Class CollectByWhereText
         ' A Page is swapped for its HTML form, because the input controls are that form's
         ' children. Only direct children are scanned, not nested ones.
         If TypeOf (parParentCtrl) Is Page Then parParentCtrl = GetPageHtmlFormObj(parParentCtrl)
-        Dim strWhereText As String = ""
+        Dim strFieldName As String = ""
         For Each eleCtrl In parParentCtrl.Controls
             Try
                 ' This is a late-bound read. A control without a WhereText member throws, the
                 ' empty Catch skips it, and scanning goes on.
-                strWhereText = eleCtrl.WhereText.ToString()
-                If Not strWhereText = "" Then
+                strFieldName = eleCtrl.WhereText.ToString()
+                If Not strFieldName = "" Then
                     GenWhereSql(eleCtrl)
                 End If
             Catch ex As Exception
@@ -61,7 +61,7 @@ Public Class CollectByWhereText
         Try
             Dim objWhereOperator As MyEnumTools.EnumSQL.WhereOperatorType
             Dim objDataType As SqlDbType = SqlDbType.VarChar
-            Dim strAtuoParam As String = ""
+            Dim strAutoParam As String = ""
             Dim strFieldName As String = parCtrl.WhereText
             Dim objVal As Object = MyWebTools.ObjCtrlTool.GetCtrlVal(parCtrl)
             Dim strFinalVal As String = ""
@@ -95,36 +95,36 @@ Public Class CollectByWhereText
                 End If
                 ' The counter moves only for terms actually added. The first term gets
                 ' @parAtuoParam1, the next @parAtuoParam2.
-                intAtuoParamNo += 1
-                strAtuoParam = "@parAtuoParam" & intAtuoParamNo
+                intAutoParamNo += 1
+                strAutoParam = "@parAtuoParam" & intAutoParamNo
                 Select Case objWhereOperator
                     Case MyEnumTools.EnumSQL.WhereOperatorType.Large_And_Equal
                         ' Only the value is a parameter. The field name from WhereText goes into
                         ' the SQL text as it stands.
-                        strWhereText &= " And " & strFieldName & " >= " & strAtuoParam
-                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAtuoParam, strFinalVal, objDataType))
+                        strWhereText &= " And " & strFieldName & " >= " & strAutoParam
+                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAutoParam, strFinalVal, objDataType))
                     Case MyEnumTools.EnumSQL.WhereOperatorType.Small_And_Equal
-                        strWhereText &= " And " & strFieldName & " <= " & strAtuoParam
-                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAtuoParam, strFinalVal, objDataType))
+                        strWhereText &= " And " & strFieldName & " <= " & strAutoParam
+                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAutoParam, strFinalVal, objDataType))
                     Case MyEnumTools.EnumSQL.WhereOperatorType.Large_Than
-                        strWhereText &= " And " & strFieldName & " > " & strAtuoParam
-                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAtuoParam, strFinalVal, objDataType))
+                        strWhereText &= " And " & strFieldName & " > " & strAutoParam
+                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAutoParam, strFinalVal, objDataType))
                     Case MyEnumTools.EnumSQL.WhereOperatorType.Small_Than
-                        strWhereText &= " And " & strFieldName & " < " & strAtuoParam
-                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAtuoParam, strFinalVal, objDataType))
+                        strWhereText &= " And " & strFieldName & " < " & strAutoParam
+                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAutoParam, strFinalVal, objDataType))
                     Case MyEnumTools.EnumSQL.WhereOperatorType.Like_AllIn
-                        strWhereText &= " And " & strFieldName & " Like " & strAtuoParam
+                        strWhereText &= " And " & strFieldName & " Like " & strAutoParam
                         ' "ab" becomes "%ab%", which matches anywhere.
-                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAtuoParam, "%" & strFinalVal & "%", objDataType))
+                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAutoParam, "%" & strFinalVal & "%", objDataType))
                     Case MyEnumTools.EnumSQL.WhereOperatorType.Like_After_NoSpace
-                        strWhereText &= " And " & strFieldName & " Like " & strAtuoParam
-                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAtuoParam, strFinalVal & "%", objDataType))
+                        strWhereText &= " And " & strFieldName & " Like " & strAutoParam
+                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAutoParam, strFinalVal & "%", objDataType))
                     Case MyEnumTools.EnumSQL.WhereOperatorType.Like_Before_NoSpace
-                        strWhereText &= " And " & strFieldName & " Like " & strAtuoParam
-                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAtuoParam, "%" & strFinalVal, objDataType))
+                        strWhereText &= " And " & strFieldName & " Like " & strAutoParam
+                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAutoParam, "%" & strFinalVal, objDataType))
                     Case Else
-                        strWhereText &= " And " & strFieldName & " = " & strAtuoParam
-                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAtuoParam, strFinalVal, objDataType))
+                        strWhereText &= " And " & strFieldName & " = " & strAutoParam
+                        objParams.Add(MyDBTools.DBSQLTool.GetSqlParameter(strAutoParam, strFinalVal, objDataType))
                 End Select
             End If
         Catch ex As Exception
@@ -135,7 +135,7 @@ Public Class CollectByWhereText
     ''' Resets the state, so parameter numbering restarts at 1.
     ''' </summary>
     Public Sub Dispose()
-        intAtuoParamNo = 0
+        intAutoParamNo = 0
         strWhereText = ""
         objParams = Nothing
     End Sub
