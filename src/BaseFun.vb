@@ -37,13 +37,13 @@ Public Class BaseFun
         ' columns from matching.
         Select Case parObjCol.DataType.Name
             Case BaseFun.DataType.Decimal.ToString, BaseFun.DataType.Double.ToString, BaseFun.DataType.Int16.ToString, BaseFun.DataType.Int32.ToString, BaseFun.DataType.Int64.ToString, BaseFun.DataType.Single.ToString _
-            , BaseFun.DataType.UInt16.ToString, BaseFun.DataType.UInt16.ToString, BaseFun.DataType.UInt32.ToString, BaseFun.DataType.UInt64.ToString
+            , BaseFun.DataType.UInt16.ToString, BaseFun.DataType.UInt32.ToString, BaseFun.DataType.UInt64.ToString
                 Return MyTools.NumTool.FormatNumberVal(Val(parObjVal & ""))
             Case BaseFun.DataType.DateTime.ToString, BaseFun.DataType.TimeSpan.ToString
                 ' A missing or non-numeric DateFormatType setting gives 0 and is handled like 1.
                 ' Only 2 selects CDateToWDate.
-                Dim _parDateType As Integer = Val(MyTools.ConfigTool.GetAppSettingVal("DateFormatType") & "")
-                Select Case _parDateType
+                Dim _intDateType As Integer = Val(MyTools.ConfigTool.GetAppSettingVal("DateFormatType") & "")
+                Select Case _intDateType
                     Case 1
                         Return MyTools.DateTool.WDateToCDate(parObjVal)
                     Case 2
@@ -74,7 +74,7 @@ Public Class BaseFun
         End If
         Select Case parObjCol.DataType.Name
             Case BaseFun.DataType.Decimal.ToString, BaseFun.DataType.Double.ToString, BaseFun.DataType.Int16.ToString, BaseFun.DataType.Int32.ToString, BaseFun.DataType.Int64.ToString, BaseFun.DataType.Single.ToString _
-                , BaseFun.DataType.UInt16.ToString, BaseFun.DataType.UInt16.ToString, BaseFun.DataType.UInt32.ToString, BaseFun.DataType.UInt64.ToString
+                , BaseFun.DataType.UInt16.ToString, BaseFun.DataType.UInt32.ToString, BaseFun.DataType.UInt64.ToString
                 ' Thousands separators are removed before Val, so "1,234.5" saves as 1234.5. Val
                 ' reads only the leading number, so "12abc" gives 12.
                 _strCalVal = Replace(parObjVal & "", ",", "")
@@ -125,8 +125,8 @@ Public Class BaseFun
                     ' none are added: "1,000" gives 1000.
                     _objVal = Val(Replace(parObjVal & "", ",", ""))
                 Case SqlDbType.DateTime, SqlDbType.SmallDateTime, SqlDbType.Date, SqlDbType.DateTime2
-                    Dim _parDateType As Integer = Val(MyTools.ConfigTool.GetAppSettingVal("DateFormatType") & "")
-                    Select Case _parDateType
+                    Dim _intDateType As Integer = Val(MyTools.ConfigTool.GetAppSettingVal("DateFormatType") & "")
+                    Select Case _intDateType
                         Case 1
                             _objVal = MyTools.DateTool.WDateToCDate(parObjVal)
                         Case 2
