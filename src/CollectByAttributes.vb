@@ -70,16 +70,15 @@ Public Class CollectByAttributes
                     ' Attributes and DBFieldName are late-bound. A control lacking Attributes
                     ' throws here, so the DBFieldName fallback is never tried and the Catch skips
                     ' that control.
-                    lvDBFieldName = CType(itemCtrl, Object).Attributes("DBFieldName")
+                    lvDBFieldName = itemCtrl.Attributes("DBFieldName")
                     If (lvDBFieldName & "") = "" Then
-                        lvDBFieldName = CType(itemCtrl, Object).DBFieldName
+                        lvDBFieldName = itemCtrl.DBFieldName
                     End If
 
                     ' A Nothing name compares equal to Nothing here. Names with no matching column
                     ' are ignored.
                     If lvDBFieldName <> Nothing AndAlso parDataRow.Table.Columns.Contains(lvDBFieldName) Then
-                        Dim tempObj As Object = Nothing
-                        tempObj = GetCtrlVal(itemCtrl)
+                        Dim tempObj As Object = GetCtrlVal(itemCtrl)
                         ' Nothing or empty text is not written, so a new row keeps that column's
                         ' default. It also does not count toward adding the row.
                         If tempObj IsNot Nothing AndAlso tempObj.ToString <> Nothing Then
@@ -117,15 +116,14 @@ Public Class CollectByAttributes
             ' Unlike the flagged overload, this one does not descend into HtmlTableCell children.
             For Each itemCtrl In parParentCtrl.Controls
                 Try
-                    lvDBFieldName = CType(itemCtrl, Object).Attributes("DBFieldName")
+                    lvDBFieldName = itemCtrl.Attributes("DBFieldName")
 
                     If (lvDBFieldName & "") = "" Then
-                        lvDBFieldName = CType(itemCtrl, Object).DBFieldName
+                        lvDBFieldName = itemCtrl.DBFieldName
                     End If
 
                     If lvDBFieldName <> Nothing AndAlso parDataRow.Table.Columns.Contains(lvDBFieldName) Then
-                        Dim tempObj As Object = Nothing
-                        tempObj = GetCtrlVal(itemCtrl)
+                        Dim tempObj As Object = GetCtrlVal(itemCtrl)
                         If tempObj IsNot Nothing AndAlso tempObj.ToString <> Nothing Then
                             If TypeOf tempObj Is Boolean Then
                                 parDataRow(lvDBFieldName) = BaseFun.GetObjValByColDataType(parDataRow.Table.Columns(lvDBFieldName), _
@@ -172,10 +170,10 @@ Public Class CollectByAttributes
                         Call SetDataToCtrl(itemCtrl, parDataRow)
                     End If
 
-                    lvDBFieldName = CType(itemCtrl, Object).Attributes("DBFieldName")
+                    lvDBFieldName = itemCtrl.Attributes("DBFieldName")
 
                     If (lvDBFieldName & "") = "" Then
-                        lvDBFieldName = CType(itemCtrl, Object).DBFieldName
+                        lvDBFieldName = itemCtrl.DBFieldName
                     End If
 
                     If lvDBFieldName <> Nothing AndAlso parDataRow.Table.Columns.Contains(lvDBFieldName) Then
@@ -217,10 +215,10 @@ Public Class CollectByAttributes
                         Call SetDataToCtrl(itemCtrl, parDataRow, parAddItem)
                     End If
 
-                    lvDBFieldName = CType(itemCtrl, Object).Attributes("DBFieldName")
+                    lvDBFieldName = itemCtrl.Attributes("DBFieldName")
 
                     If (lvDBFieldName & "") = "" Then
-                        lvDBFieldName = CType(itemCtrl, Object).DBFieldName
+                        lvDBFieldName = itemCtrl.DBFieldName
                     End If
 
                     If lvDBFieldName <> Nothing AndAlso parDataRow.Table.Columns.Contains(lvDBFieldName) Then

@@ -52,7 +52,7 @@ Public Class CollectByDataTable
                 End If
 
                 '字段值转换依照字段类别 SetValByColDataType
-                parDataRow(lcCol.ColumnName) = CObj(BaseFun.GetObjValByColDataType(lcCol, lvObjValue))
+                parDataRow(lcCol.ColumnName) = BaseFun.GetObjValByColDataType(lcCol, lvObjValue)
 
             Next
             '输出如过该单有任何一栏位有资料要新增一笔
@@ -72,7 +72,7 @@ Public Class CollectByDataTable
                 lvObjValue = ObjCtrlTool.GetCtrlVal(parCtrl, parCtlInitalName & lcCol.ColumnName)
 
                 '字段值转换依照字段类别 SetValByColDataType
-                parDataRow(lcCol.ColumnName) = CObj(BaseFun.GetObjValByColDataType(lcCol, lvObjValue))
+                parDataRow(lcCol.ColumnName) = BaseFun.GetObjValByColDataType(lcCol, lvObjValue)
 
             Next
         End Sub
@@ -126,7 +126,6 @@ Public Class CollectByDataTable
             Dim lvMainFlag As Boolean
             For Each lcDataRow As GridViewRow In parGridView.Rows
                 '判斷是否有勾選刪除
-                lvMainFlag = False
                 lvMainFlag = CStr(ObjCtrlTool.GetCtrlVal(lcDataRow, parDelCBName) & "").ToMyBoolean
                 If lvMainFlag = False Then
                     CollectByDataTable.SingleData.CollectData(lcDataRow, parDT, parCtlInitalName)
@@ -141,7 +140,6 @@ Public Class CollectByDataTable
             Dim lvMainFlag As Boolean
             For Each lcDataRow As DataGridItem In parDataGrid.Items
                 '判斷是否有勾選刪除
-                lvMainFlag = False
                 lvMainFlag = CStr(ObjCtrlTool.GetCtrlVal(lcDataRow, parDelCBName) & "").ToMyBoolean
                 If lvMainFlag = False Then
                     CollectByDataTable.SingleData.CollectData(lcDataRow, parDT, parCtlInitalName)
@@ -156,7 +154,6 @@ Public Class CollectByDataTable
             Dim lvMainFlag As String
             For Each lcDataRow As RepeaterItem In parRepeater.Items
                 '判斷是否有勾選刪除
-                lvMainFlag = ""
                 lvMainFlag = CStr(ObjCtrlTool.GetCtrlVal(lcDataRow, parDelCBName) & "")
                 If Not lvMainFlag.ToMyBoolean Then
                     CollectByDataTable.SingleData.CollectData(lcDataRow, parDT, parCtlInitalName)

@@ -36,7 +36,7 @@ Public Class CollectByEntity
             Dim lvRowChange As Boolean = False
             Dim lvDBFieldName As String = ""
             ' The property list is read once per call and used only for the name check.
-            Dim lvEntity As Array = parEntityObj.GetType.GetProperties().ToArray()
+            Dim lvEntity As Array = parEntityObj.GetType.GetProperties()
             Dim lvCtrl, lvVal As Object
             ' Only direct children are scanned, not nested containers; the grid callers pass each
             ' cell in turn for this reason.
@@ -70,7 +70,6 @@ Public Class CollectByEntity
         ''' emptied properties blanks the matching controls.
         ''' </summary>
         Public Shared Sub ClearCtrlData(ByRef parParentCtrl As Object, ByRef parEntityObj As Object)
-            Dim lvProcess As Boolean = False
             If parParentCtrl Is Nothing Then
                 parParentCtrl = CType(System.Web.HttpContext.Current.Handler, Web.UI.Page)
             End If
@@ -95,7 +94,7 @@ Public Class CollectByEntity
                 Next
             End If
             Dim lvDBFieldName As String = ""
-            Dim lvEntity As Array = parEntityObj.GetType.GetProperties().ToArray()
+            Dim lvEntity As Array = parEntityObj.GetType.GetProperties()
             For Each lvCtrl In parParentCtrl.Controls
                 Try
                     lvDBFieldName = lvCtrl.Attributes("DBFieldName")
@@ -213,7 +212,6 @@ Public Class CollectByEntity
             For Each lvTmpRow In parGridCtrl.Items
                 ' The list is read by row position, so it must hold at least as many entries as
                 ' the grid has rows, or the index throws.
-                lvTmpRow = parGridCtrl.Items(lvTmpRow.ItemIndex)
                 For Each lvCtrl In lvTmpRow.Controls
                     CollectByEntity.SingleData.SetDataToCtrl(lvCtrl, parList(lvTmpRow.ItemIndex))
                 Next
@@ -222,7 +220,6 @@ Public Class CollectByEntity
         Public Shared Sub SetDataToGridCtrl(ByRef parGridCtrl As Web.UI.WebControls.GridView, ByRef parList As Generic.List(Of Object))
             Dim lvTmpRow As Web.UI.WebControls.GridViewRow
             For Each lvTmpRow In parGridCtrl.Rows
-                lvTmpRow = parGridCtrl.Rows(lvTmpRow.RowIndex)
                 For Each lvCtrl In lvTmpRow.Controls
                     ' Same rule as the DataGrid version: one list entry per RowIndex, starting at
                     ' 0.
@@ -252,13 +249,11 @@ Public Class CollectByEntity
     Private Shared Sub SetEntityVal(ByRef parEntityObj As Object, ByVal parEntityName As String, ByVal parValue As Object)
         Dim lvTmpProp As Reflection.PropertyInfo
         Dim lvPropVal As Object
-        Dim lvSetFlag As Boolean
         ' The first writable property with the name gets the value after
         ' BaseFun.GetObjValByEntityDataType maps it using that property, converted to its type.
         For Each lvTmpProp In parEntityObj.GetType.GetProperties()
             If lvTmpProp.CanWrite Then
-                lvSetFlag = lvTmpProp.Name = parEntityName
-                If lvSetFlag Then
+                If lvTmpProp.Name = parEntityName Then
                     lvPropVal = BaseFun.GetObjValByEntityDataType(lvTmpProp, parValue)
                     lvTmpProp.SetValue(parEntityObj, Convert.ChangeType(lvPropVal, lvTmpProp.PropertyType), Nothing)
                     Exit Sub
@@ -269,12 +264,10 @@ Public Class CollectByEntity
     Private Shared Sub SetObjVal(ByRef parEntityObj As Object, ByVal parEntityName As String, ByVal parObjCtrl As Object)
         Dim lvTmpProp As Reflection.PropertyInfo
         Dim lvPropVal As Object
-        Dim lvSetFlag As Boolean
         Dim lvInitVal As Object
         For Each lvTmpProp In parEntityObj.GetType.GetProperties()
             If lvTmpProp.CanWrite Then
-                lvSetFlag = lvTmpProp.Name = parEntityName
-                If lvSetFlag Then
+                If lvTmpProp.Name = parEntityName Then
                     ' The current property value passes through BaseFun before it is written to
                     ' the control.
                     lvInitVal = lvTmpProp.GetValue(parEntityObj, Nothing)
