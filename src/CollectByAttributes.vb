@@ -58,7 +58,7 @@ Public Class CollectByAttributes
 
             Dim lvDBFieldName As String = ""
             ' Only direct children are scanned. The one exception is HtmlTableCell, which is
-            ' searched recursively above. Any other nested container is not searched. A parent
+            ' searched recursively below. Any other nested container is not searched. A parent
             ' without Controls fails here, outside the Try.
             For Each itemCtrl In parParentCtrl.Controls
 

@@ -51,7 +51,7 @@ Public Class CollectByDataTable
                     lvMainFlag = True
                 End If
 
-                '字段值转换依照字段类别 SetValByColDataType
+                '字段值转换依照字段类别 GetObjValByColDataType
                 parDataRow(lcCol.ColumnName) = BaseFun.GetObjValByColDataType(lcCol, lvObjValue)
 
             Next
@@ -71,7 +71,7 @@ Public Class CollectByDataTable
                 '取出控件值
                 lvObjValue = ObjCtrlTool.GetCtrlVal(parCtrl, parCtlInitalName & lcCol.ColumnName)
 
-                '字段值转换依照字段类别 SetValByColDataType
+                '字段值转换依照字段类别 GetObjValByColDataType
                 parDataRow(lcCol.ColumnName) = BaseFun.GetObjValByColDataType(lcCol, lvObjValue)
 
             Next
